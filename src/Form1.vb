@@ -199,7 +199,7 @@ Public Class Form1
                                                 Label2.Text = "loading package"
                                             End Sub)) 'This is Invokes your form thread and updates it.
 
-                If forgetouse <> Nothing Then
+                If forgeversion <> Nothing Then
                     If Not My.Computer.FileSystem.DirectoryExists(forgetouse) Then
                         My.Computer.FileSystem.CreateDirectory(forgetouse)
                     End If

@@ -560,6 +560,7 @@ Public Class Form1
                     End If
                 End If
                 Button1.Enabled = True 'enable because we got our info. so just let it proceed to install - will handle downloads.
+                My.Computer.FileSystem.CreateDirectory(appdata + "\brivanor\mod_temp\")
                 If Not My.Computer.FileSystem.FileExists(modtemp & ".txt") Then
                     My.Computer.FileSystem.WriteAllText("" + modtemp + ".txt", "" + modVersion_new + "", False)
                 Else

@@ -65,8 +65,17 @@ Public Class Host
         Loop
     End Sub
 
+    'Waits for the message and until the boxes answered so far are closed.
     Public Sub WaitForMessage(ByVal start As String)
         WaitFor(Function() Messages.Any(Function(m) m.StartsWith(start)))
+        WaitFor(Function() clicked.All(Function(box) box.IsDisposed OrElse Not box.Visible))
+    End Sub
+
+    'Leaves a downloaded mod package and its version file, as an earlier run would.
+    Public Sub CacheMod(ByVal version As String)
+        Directory.CreateDirectory(Path.GetDirectoryName(ModTemp))
+        File.WriteAllBytes(ModTemp, New Byte(199) {})
+        File.WriteAllText(ModTemp + ".txt", version)
     End Sub
 
     'Installs with the given answer to "Backup Minecraft before installing?" and waits until the install is done.

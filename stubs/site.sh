@@ -17,7 +17,7 @@ cp "$stubs/site/FieldViewer1.2.5.txt" "$www/"
 (cd "$stubs/site/mod" && python3 -m zipfile -c "$www/FieldViewer1.2.5.zip" class mods resources minecraft)
 (cd "$stubs/site/prereq" && python3 -m zipfile -c "$www/ModLoader.zip" class)
 dotnet restore "$stubs/../src/FieldViewerModInstaller.vbproj" >/dev/null
-cp ~/.nuget/packages/sharpziplib/1.4.2/lib/netstandard2.0/ICSharpCode.SharpZipLib.dll "$www/"
+cp "${NUGET_PACKAGES:-$HOME/.nuget/packages}/sharpziplib/1.4.2/lib/netstandard2.0/ICSharpCode.SharpZipLib.dll" "$www/"
 
 cert=/usr/local/share/ca-certificates/fieldviewer-site.crt
 key=/etc/ssl/private/fieldviewer-site.key

@@ -15,7 +15,7 @@ Public Class Host
     Public ReadOnly ModTemp As String = Path.Combine(AppData, "brivanor", "mod_temp", "FieldViewer1.2.5.zip")
     Public ReadOnly Backups As String = Path.Combine(WorkDir, "C:", "Minecraft_Backup")
     Public ReadOnly Messages As New List(Of String)
-    'The start of a message and the button that answers it; any other message box is answered OK, and Nothing leaves it open.
+    'The start of a message and the button that answers it; any other message box is answered OK.
     Public ReadOnly Replies As New Dictionary(Of String, String)
     Public Form As Form1
 

@@ -144,44 +144,56 @@ Public Class Form1
 
     Public Sub backup()
         SyncLock "runner" 'lock
-            MsgBox("Depending on how many world saves you have and how big they are the backup might take a while. Please be Patient!")
+            Try
+                MsgBox("Depending on how many world saves you have and how big they are the backup might take a while. Please be Patient!")
 
-            If Not Directory.Exists("C:\Minecraft_Backup\") Then
-                Directory.CreateDirectory("C:\Minecraft_Backup\")
-            End If
+                If Not Directory.Exists("C:\Minecraft_Backup\") Then
+                    Directory.CreateDirectory("C:\Minecraft_Backup\")
+                End If
 
-            Me.Invoke(New MethodInvoker(Sub()
-                                            Label2.Text = "packing backup files"
-                                        End Sub))
+                Me.Invoke(New MethodInvoker(Sub()
+                                                Label2.Text = "packing backup files"
+                                            End Sub))
 
-            Dim dt As String = Format(Now, "dd-MM-yyyy") 'date
-            Dim tm As String = Format(Now, "Hmm") 'time
-            Dim filename As String = dt + "@" + tm 'time stamp
+                Dim dt As String = Format(Now, "dd-MM-yyyy") 'date
+                Dim tm As String = Format(Now, "Hmm") 'time
+                Dim filename As String = dt + "@" + tm 'time stamp
 
-            Dim backupTitle As String = backupname
+                Dim backupTitle As String = backupname
 
-            'delete tga files
-            Me.Invoke(New MethodInvoker(Sub()
-                                            Label2.Text = "removing tga files"
-                                        End Sub))
-            If My.Computer.FileSystem.FileExists(appdata + "\.minecraft\screenshots\*.tga") Then
-                Kill(appdata + "\.minecraft\screenshots\*.tga")
-            End If
+                'delete tga files
+                Me.Invoke(New MethodInvoker(Sub()
+                                                Label2.Text = "removing tga files"
+                                            End Sub))
+                If My.Computer.FileSystem.FileExists(appdata + "\.minecraft\screenshots\*.tga") Then
+                    Kill(appdata + "\.minecraft\screenshots\*.tga")
+                End If
 
-            'Backup file with full path
-            Dim filepath As String = "C:\Minecraft_Backup\" & filename & " (" & backupTitle & ").zip" 'has to be zip. zipping works as it compresses the backup.
+                'Backup file with full path
+                Dim filepath As String = "C:\Minecraft_Backup\" & filename & " (" & backupTitle & ").zip" 'has to be zip. zipping works as it compresses the backup.
 
-            Me.Invoke(New MethodInvoker(Sub()
-                                            Label2.Text = "compressing backup files"
-                                        End Sub))
-            Dim backup_File As ICSharpCode.SharpZipLib.Zip.FastZip
-            backup_File = New ICSharpCode.SharpZipLib.Zip.FastZip
-            backup_File.CreateZip(filepath, minecraft1Path, True, "")
+                Me.Invoke(New MethodInvoker(Sub()
+                                                Label2.Text = "compressing backup files"
+                                            End Sub))
+                Dim backup_File As ICSharpCode.SharpZipLib.Zip.FastZip
+                backup_File = New ICSharpCode.SharpZipLib.Zip.FastZip
+                backup_File.CreateZip(filepath, minecraft1Path, True, "")
 
-            MsgBox("A backup of your Minecraft has been created." + vbNewLine + vbNewLine + "It can be found by going to C:\Minecraft_Backup")
-            Me.Invoke(New MethodInvoker(Sub()
-                                            callInstaller()
-                                        End Sub))
+                MsgBox("A backup of your Minecraft has been created." + vbNewLine + vbNewLine + "It can be found by going to C:\Minecraft_Backup")
+                Me.Invoke(New MethodInvoker(Sub()
+                                                callInstaller()
+                                            End Sub))
+            Catch ex As Exception
+                Try
+                    threadwork = False
+                    Me.Invoke(New MethodInvoker(Sub()
+                                                    Label2.Visible = False
+                                                End Sub))
+                    MsgBox(ex.Message)
+                Catch exx As Exception
+
+                End Try
+            End Try
         End SyncLock
     End Sub
 

@@ -33,6 +33,21 @@ Public Class InstallTests
     End Sub
 
     <Fact>
+    Public Sub ReportsABackupThatFailsAndInstallsNothing()
+        Using host As New Host()
+            Directory.Delete(host.Backups) 'the backup's zip cannot be written
+            host.Show()
+            host.Replies("Backup Minecraft") = "Yes"
+            host.Click(host.Form.Button1)
+            host.WaitFor(Function() host.Messages.Count = 3 AndAlso Not host.Form.Label2.Visible)
+            Assert.Contains("Minecraft_Backup", host.Messages.Last())
+            Assert.Equal({"META-INF/MANIFEST.MF", "Minecraft.class", "a.class"}, host.JarEntries())
+            host.Form.Close()
+            Assert.True(host.Form.IsDisposed)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub InstallsWhenTheModInfoNamesNoPrerequisite()
         Using host As New Host()
             host.Serve("FieldViewer1.2.5.txt", "v1 https://downloads.example/ 1.3")

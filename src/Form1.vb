@@ -165,7 +165,7 @@ Public Class Form1
                 Me.Invoke(New MethodInvoker(Sub()
                                                 Label2.Text = "removing tga files"
                                             End Sub))
-                If My.Computer.FileSystem.FileExists(appdata + "\.minecraft\screenshots\*.tga") Then
+                If Dir(appdata + "\.minecraft\screenshots\*.tga") <> "" Then
                     Kill(appdata + "\.minecraft\screenshots\*.tga")
                 End If
 
@@ -515,7 +515,9 @@ Public Class Form1
         Catch ex As Exception
             'Message the user.
             Timer1.Enabled = False 'Disable the file changed event handler now.
-            Label4.Text = modIs + " " + mineccraftversion
+            Me.Invoke(New MethodInvoker(Sub()
+                                            Label4.Text = modIs + " " + mineccraftversion
+                                        End Sub))
             If My.Computer.FileSystem.FileExists(modtemp) Then
                 Dim filesize As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(modtemp)
                 If filesize.Length >= 2 Then

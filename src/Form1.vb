@@ -32,7 +32,7 @@ Public Class Form1
     Dim modtemp As String = appdata + "\brivanor\mod_temp\FieldViewer1.2.5.zip"
     Dim version As String = "v1"
     Dim msgboxname As String = modIs + " Mod Installed"
-    Dim mineccraftversion As String = " for Minecraft 1.2.5"
+    Dim minecraftversion As String = " for Minecraft 1.2.5"
     Dim backupname As String = "Before Installing " + modIs
 
     'leave next pre requisites part out of edit. just change url and file name at the bottom
@@ -317,11 +317,11 @@ Public Class Form1
                                                     ProgressBar1.Value = 39
                                                 End Sub))
                     For Each entry In resdir.GetFileSystemInfos()
-                        Dim desttFile As String = Path.Combine(res1Path, entry.Name)
+                        Dim destFile As String = Path.Combine(res1Path, entry.Name)
                         If TypeOf entry Is FileInfo Then
-                            File.Copy(entry.FullName, desttFile, True) ' Copy file.
+                            File.Copy(entry.FullName, destFile, True) ' Copy file.
                         Else
-                            My.Computer.FileSystem.CopyDirectory(entry.FullName, desttFile, True) ' Copy directory.
+                            My.Computer.FileSystem.CopyDirectory(entry.FullName, destFile, True) ' Copy directory.
                         End If
                     Next
                 End If
@@ -338,11 +338,11 @@ Public Class Form1
                                                     ProgressBar1.Value = 50
                                                 End Sub))
                     For Each entry In mindir.GetFileSystemInfos()
-                        Dim desttFile As String = Path.Combine(minecraft1Path, entry.Name)
+                        Dim destFile As String = Path.Combine(minecraft1Path, entry.Name)
                         If TypeOf entry Is FileInfo Then
-                            File.Copy(entry.FullName, desttFile, True) ' Copy file.
+                            File.Copy(entry.FullName, destFile, True) ' Copy file.
                         Else
-                            My.Computer.FileSystem.CopyDirectory(entry.FullName, desttFile, True) ' Copy directory.
+                            My.Computer.FileSystem.CopyDirectory(entry.FullName, destFile, True) ' Copy directory.
                         End If
                     Next
                 End If
@@ -516,7 +516,7 @@ Public Class Form1
             'Message the user.
             Timer1.Enabled = False 'Disable the file changed event handler now.
             Me.Invoke(New MethodInvoker(Sub()
-                                            Label4.Text = modIs + " " + mineccraftversion
+                                            Label4.Text = modIs + " " + minecraftversion
                                         End Sub))
             If My.Computer.FileSystem.FileExists(modtemp) Then
                 Dim filesize As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(modtemp)
@@ -567,7 +567,7 @@ Public Class Form1
                         forgeversion = forgeName
                     End If
                 End If
-                Label4.Text = modIs + " " + modVersion_new + mineccraftversion
+                Label4.Text = modIs + " " + modVersion_new + minecraftversion
                 If My.Computer.FileSystem.FileExists(modtemp) Then
                     If My.Computer.FileSystem.GetFileInfo(modtemp).Length <= 120 Then
                         My.Computer.FileSystem.DeleteFile(modtemp)

@@ -21,7 +21,7 @@ Public Class Form1
     Dim configPath As String = appdata + "\.minecraft\config\"
     Dim minecraftBackup As String = "C:\Minecraft_Backup"
     Dim threadwork As Boolean
-    Dim tempp() As String
+    Dim versionInfoFields() As String
     Dim version_info As String
     Dim modVersion_Installed As String
     Dim modVersion_new As String
@@ -66,8 +66,8 @@ Public Class Form1
             BackgroundWorker1.RunWorkerAsync()
         End If
 
-        Dim temp As New Threading.Thread(AddressOf tempclear)
-        temp.Start()
+        Dim clearThread As New Threading.Thread(AddressOf tempclear)
+        clearThread.Start()
     End Sub
 
     'Pre req start - mod authour if you just want to extract put all this in there
@@ -115,8 +115,8 @@ Public Class Form1
                 Label2.Text = "Backing Up Minecraft.." 'Status
 
                 threadwork = True
-                Dim tthread As New Threading.Thread(AddressOf backup) 'creates another thread
-                tthread.Start()
+                Dim backupThread As New Threading.Thread(AddressOf backup) 'creates another thread
+                backupThread.Start()
 
             ElseIf msg = MsgBoxResult.No Then
                 Label2.Visible = True
@@ -135,8 +135,8 @@ Public Class Form1
             threadwork = True 'work has begined
             ProgressBar1.Visible = True 'show the progress bar
 
-            Dim Thread As New Threading.Thread(AddressOf Installer) 'creates another thread
-            Thread.Start()
+            Dim installThread As New Threading.Thread(AddressOf Installer) 'creates another thread
+            installThread.Start()
         Catch ex As Exception
 
         End Try
@@ -418,8 +418,8 @@ Public Class Form1
                         My.Computer.FileSystem.DeleteFile(modtemp + ".txt")
                     End If
                     SharpDownloadCheck()
-                    Dim temp2 As New Threading.Thread(AddressOf tempclear)
-                    temp2.Start()
+                    Dim clearThread As New Threading.Thread(AddressOf tempclear)
+                    clearThread.Start()
                     MsgBox(ex.Message)
                 Catch exx As Exception
 
@@ -559,10 +559,10 @@ Public Class Form1
         Try
             If Not version_info = Nothing Then
                 Timer1.Enabled = False 'disable the file changed event handler for the info as we already got it.
-                tempp = version_info.Split(CType(Nothing, Char()), StringSplitOptions.RemoveEmptyEntries)
-                modVersion_new = tempp(2).Trim 'mod version on metadata file
-                If tempp.Count > 3 Then
-                    Dim forgeName As String = tempp(3).Trim
+                versionInfoFields = version_info.Split(CType(Nothing, Char()), StringSplitOptions.RemoveEmptyEntries)
+                modVersion_new = versionInfoFields(2).Trim 'mod version on metadata file
+                If versionInfoFields.Count > 3 Then
+                    Dim forgeName As String = versionInfoFields(3).Trim
                     If IsPlainFileName(forgeName) Then
                         forgeversion = forgeName
                     End If
@@ -592,18 +592,18 @@ Public Class Form1
                 End If
 
 
-                If tempp(0) = "" Then
+                If versionInfoFields(0) = "" Then
                     Return 'nothing in the file info so dont bother the user with update.
                 End If
 
-                If tempp(0) = version Then
+                If versionInfoFields(0) = version Then
                 Else
                     'new installer version so we can prompt to go to a download site.
                     Dim result As MsgBoxResult = MsgBox("There is an updated installer for this mod!" + vbNewLine + "Would you like to visit installer page for download?", MsgBoxStyle.YesNo)
                     If result = MsgBoxResult.Yes Then
                         Try
                             'if you have updated you dont wanna download an old mod do you?
-                            Dim updatePage As String = tempp(1).Trim
+                            Dim updatePage As String = versionInfoFields(1).Trim
                             If updatePage.StartsWith("http://", StringComparison.OrdinalIgnoreCase) OrElse updatePage.StartsWith("https://", StringComparison.OrdinalIgnoreCase) Then
                                 System.Diagnostics.Process.Start(updatePage)
                             End If

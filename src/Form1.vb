@@ -27,8 +27,8 @@ Public Class Form1
     Dim modVersion_new As String
     Dim webpage As String = "http://forum.minecraftuser.jp/viewtopic.php?f=13&t=4959"
     Dim modIs As String = "FieldViewer" 'the name of the mods package.
-    Dim aboutdownload As String = ("https://downloads.example/FieldViewer1.2.5.txt") ''has mod info as updater info.
-    Dim mod_download As String = ("https://downloads.example/FieldViewer1.2.5.zip") 'the mod file.
+    Dim aboutdownload As String = "https://downloads.example/FieldViewer1.2.5.txt" ''has mod info as updater info.
+    Dim mod_download As String = "https://downloads.example/FieldViewer1.2.5.zip" 'the mod file.
     Dim modtemp As String = appdata + "\brivanor\mod_temp\FieldViewer1.2.5.zip"
     Dim version As String = "v1"
     Dim msgboxname As String = modIs + " Mod Installed"
@@ -38,7 +38,7 @@ Public Class Form1
     'leave next pre requisites part out of edit. just change url and file name at the bottom
     Dim forgetouse As String = appdata + "\brivanor\mod_prerequisites\"
     Dim forgeversion As String
-    Dim forgetodownload As String = ("https://prereq.example/")
+    Dim forgetodownload As String = "https://prereq.example/"
 
 #Region "exit"
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing 'handles closing
@@ -159,8 +159,6 @@ Public Class Form1
                 Dim tm As String = Format(Now, "Hmm") 'time
                 Dim filename As String = dt + "@" + tm 'time stamp
 
-                Dim backupTitle As String = backupname
-
                 'delete tga files
                 Me.Invoke(New MethodInvoker(Sub()
                                                 Label2.Text = "removing tga files"
@@ -170,7 +168,7 @@ Public Class Form1
                 End If
 
                 'Backup file with full path
-                Dim filepath As String = "C:\Minecraft_Backup\" & filename & " (" & backupTitle & ").zip" 'has to be zip. zipping works as it compresses the backup.
+                Dim filepath As String = "C:\Minecraft_Backup\" & filename & " (" & backupname & ").zip" 'has to be zip. zipping works as it compresses the backup.
 
                 Me.Invoke(New MethodInvoker(Sub()
                                                 Label2.Text = "compressing backup files"
@@ -446,9 +444,6 @@ Public Class Form1
 
     Private Sub Button2_Click(sender As System.Object, e As System.EventArgs) Handles Button2.Click
         Try
-            Dim appdata As String
-            appdata = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-            Dim Path As String = appdata + "\.minecraft"
             Dim FilePath As String = ""
 
             Dim result As MsgBoxResult = MsgBox("Are you sure you wish to restore to earlier backup?", MsgBoxStyle.YesNo)
@@ -576,7 +571,7 @@ Public Class Form1
                 Button1.Enabled = True 'enable because we got our info. so just let it proceed to install - will handle downloads.
                 My.Computer.FileSystem.CreateDirectory(appdata + "\brivanor\mod_temp\")
                 If Not My.Computer.FileSystem.FileExists(modtemp & ".txt") Then
-                    My.Computer.FileSystem.WriteAllText("" + modtemp + ".txt", "" + modVersion_new + "", False)
+                    My.Computer.FileSystem.WriteAllText(modtemp + ".txt", modVersion_new, False)
                 Else
                     If My.Computer.FileSystem.FileExists(modtemp & ".txt") Then
                         modVersion_Installed = My.Computer.FileSystem.ReadAllText(modtemp + ".txt")
@@ -586,7 +581,7 @@ Public Class Form1
                             If My.Computer.FileSystem.FileExists(modtemp) Then
                                 My.Computer.FileSystem.DeleteFile(modtemp)
                             End If
-                            My.Computer.FileSystem.WriteAllText("" + modtemp + ".txt", "" + modVersion_new + "", False)
+                            My.Computer.FileSystem.WriteAllText(modtemp + ".txt", modVersion_new, False)
                         End If
                     End If
                 End If

@@ -494,8 +494,8 @@ Public Class Form1
 
     Private Sub Label5_Click(sender As System.Object, e As System.EventArgs) Handles Label5.Click
         'I want to check to see if Backup folder exists
-        If My.Computer.FileSystem.DirectoryExists("C:\Minecraft_Backup") Then
-            System.Diagnostics.Process.Start("C:\Minecraft_Backup")
+        If My.Computer.FileSystem.DirectoryExists(minecraftBackup) Then
+            System.Diagnostics.Process.Start(minecraftBackup)
         End If
     End Sub
 
